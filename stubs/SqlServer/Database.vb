@@ -230,10 +230,10 @@ Public Class Database
         End If
         Try
             Select Case Target.BaseType
-                Case "int", "smallint", "tinyint" : Return CInt(Given)
+                Case "int" : Return CInt(Given)
                 Case "bigint" : Return CLng(Given)
                 Case "bit" : Return CBool(Given)
-                Case "float", "real" : Return CDbl(Given)
+                Case "float" : Return CDbl(Given)
                 Case Else : Return CStr(Given)
             End Select
         Catch ex As Exception When TypeOf ex Is InvalidCastException OrElse TypeOf ex Is OverflowException

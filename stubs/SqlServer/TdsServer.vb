@@ -198,16 +198,14 @@ Public Class TdsServer
         For Each c As Column In Columns
             W.Write(0UI)
             W.Write(CUShort(If(c.Nullable, 1, 0) Or If(c.Identity, &H10, 0)))
-            Select Case c.BaseType
-                Case "int", "smallint", "tinyint" : W.Write(New Byte() {&H26, 4})
-                Case "bigint" : W.Write(New Byte() {&H26, 8})
-                Case "bit" : W.Write(New Byte() {&H68, 1})
-                Case "float", "real" : W.Write(New Byte() {&H6D, 8})
-                Case Else
-                    W.Write(CByte(&HE7))
-                    W.Write(CUShort(8000))
-                    W.Write(Collation)
-            End Select
+            Dim Numeric() As Byte = NumericType(c)
+            If Numeric IsNot Nothing Then
+                W.Write(Numeric)
+            Else
+                W.Write(CByte(&HE7))
+                W.Write(CUShort(8000))
+                W.Write(Collation)
+            End If
             W.Write(Varchar(c.Name))
         Next
     End Sub
@@ -216,33 +214,44 @@ Public Class TdsServer
         W.Write(CByte(&HD1))
         For i As Integer = 0 To Columns.Count - 1
             Dim Value As Object = Row(i)
-            Select Case Columns(i).BaseType
-                Case "int", "smallint", "tinyint", "bigint", "bit", "float", "real"
-                    If Value Is Nothing Then
-                        W.Write(CByte(0))
-                    ElseIf Columns(i).BaseType = "bit" Then
-                        W.Write(New Byte() {1, If(CBool(Value), CByte(1), CByte(0))})
-                    ElseIf Columns(i).BaseType = "bigint" Then
-                        W.Write(CByte(8))
-                        W.Write(CLng(Value))
-                    ElseIf Columns(i).BaseType.EndsWith("int") Then
-                        W.Write(CByte(4))
-                        W.Write(CInt(Value))
-                    Else
-                        W.Write(CByte(8))
-                        W.Write(CDbl(Value))
-                    End If
-                Case Else
-                    If Value Is Nothing Then
-                        W.Write(&HFFFFUS)
-                    Else
-                        Dim Text() As Byte = Encoding.Unicode.GetBytes(CStr(Value))
-                        W.Write(CUShort(Text.Length))
-                        W.Write(Text)
-                    End If
-            End Select
+            If NumericType(Columns(i)) Is Nothing Then
+                If Value Is Nothing Then
+                    W.Write(&HFFFFUS)
+                Else
+                    Dim Text() As Byte = Encoding.Unicode.GetBytes(CStr(Value))
+                    W.Write(CUShort(Text.Length))
+                    W.Write(Text)
+                End If
+            ElseIf Value Is Nothing Then
+                W.Write(CByte(0))
+            Else
+                Dim Data() As Byte
+                Select Case Columns(i).BaseType
+                    Case "bit" : Data = New Byte() {If(CBool(Value), CByte(1), CByte(0))}
+                    Case "bigint" : Data = BitConverter.GetBytes(CLng(Value))
+                    Case "float" : Data = BitConverter.GetBytes(CDbl(Value))
+                    Case Else : Data = BitConverter.GetBytes(CInt(Value))
+                End Select
+                ' A NOT NULL column has the fixed-length type, whose values carry no length.
+                If Columns(i).Nullable Then W.Write(CByte(Data.Length))
+                W.Write(Data)
+            End If
         Next
     End Sub
+
+    ''' <summary>
+    ''' The TDS type of a numeric column: the fixed-length one for NOT NULL, since SqlClient reads a
+    ''' NOT NULL column so, else the nullable one with its length. Nothing for a text column.
+    ''' </summary>
+    Private Shared Function NumericType(ByVal c As Column) As Byte()
+        Select Case c.BaseType
+            Case "int" : Return If(c.Nullable, New Byte() {&H26, 4}, New Byte() {&H38})
+            Case "bigint" : Return If(c.Nullable, New Byte() {&H26, 8}, New Byte() {&H7F})
+            Case "bit" : Return If(c.Nullable, New Byte() {&H68, 1}, New Byte() {&H32})
+            Case "float" : Return If(c.Nullable, New Byte() {&H6D, 8}, New Byte() {&H3E})
+        End Select
+        Return Nothing
+    End Function
 
     ''' <summary>DONE: Status (0x10 count valid, 0x02 error), CurCmd, row count.</summary>
     Private Shared Function Done(ByVal Status As UShort, ByVal Count As Long) As Byte()
