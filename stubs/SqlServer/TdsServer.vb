@@ -70,6 +70,10 @@ Public Class TdsServer
             End Using
         Catch ex As Exception When TypeOf ex Is IOException OrElse TypeOf ex Is ObjectDisposedException
             ' The client went away, or the server was stopped.
+        Finally
+            SyncLock Clients
+                Clients.Remove(Client)
+            End SyncLock
         End Try
     End Sub
 
